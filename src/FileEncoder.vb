@@ -100,6 +100,8 @@ Public Class FileEncoder
 
 
         Catch ex As Exception
+            '失敗した CryptoStream は閉じると同じ例外を再び投げるため、Finally では閉じない
+            cs = Nothing
             If IsEncode Then
                 Throw New Exception("暗号化処理に失敗しました。", ex)
             Else
@@ -205,6 +207,8 @@ Public Class FileEncoder
 
 
         Catch ex As Exception
+            '失敗した CryptoStream は閉じると同じ例外を再び投げるため、Finally では閉じない
+            cs = Nothing
             If IsEncode Then
                 Throw New Exception("暗号化処理に失敗しました。", ex)
             Else
