@@ -26,48 +26,44 @@ Public Class ConfigUtil
         Dim Found As Boolean
 
         Try
-            ' An empty path changes only the running process's AppSettings collection. No file is
-            ' loaded or saved on this path, unlike the other methods here, which fall back to
-            ' GetConfigFilePath.
             If FilePath = "" Then
-                ConfigurationManager.AppSettings.Set(Key, Value)
-            Else
-                Doc = New XmlDocument()
-                Doc.Load(FilePath)
-
-                Found = False
-                ' Element names are case-sensitive. If configuration or appSettings is missing,
-                ' Item returns Nothing and the loop throws, which surfaces as the update failure
-                ' below.
-                For Each elem In Doc.Item("configuration").Item("appSettings")
-                    ' Every add element under appSettings must carry a key attribute for this
-                    ' comparison to run. The loop does not stop at the first match, so duplicate
-                    ' keys all receive the new value.
-                    If elem.Name = "add" AndAlso _
-                        elem.Attributes.GetNamedItem("key").Value = Key Then
-
-                        elem.Attributes.GetNamedItem("value").Value = Value
-                        Found = True
-                    End If
-                Next elem
-
-                ' The new add element goes at the end of appSettings with key first, then value.
-                If Not Found Then
-                    '追加
-                    newElem = Doc.CreateElement("add")
-                    newKey = Doc.CreateAttribute("key")
-                    newKey.Value = Key
-                    newValue = Doc.CreateAttribute("value")
-                    newValue.Value = Value
-
-                    newElem.Attributes.Append(newKey)
-                    newElem.Attributes.Append(newValue)
-                    Doc.Item("configuration").Item("appSettings").AppendChild(newElem)
-
-                End If
-                ' The whole document is written back, and only when no step above has thrown.
-                Doc.Save(FilePath)
+                FilePath = GetConfigFilePath()
             End If
+            Doc = New XmlDocument()
+            Doc.Load(FilePath)
+
+            Found = False
+            ' Element names are case-sensitive. If configuration or appSettings is missing,
+            ' Item returns Nothing and the loop throws, which surfaces as the update failure
+            ' below.
+            For Each elem In Doc.Item("configuration").Item("appSettings")
+                ' Every add element under appSettings must carry a key attribute for this
+                ' comparison to run. The loop does not stop at the first match, so duplicate
+                ' keys all receive the new value.
+                If elem.Name = "add" AndAlso _
+                    elem.Attributes.GetNamedItem("key").Value = Key Then
+
+                    elem.Attributes.GetNamedItem("value").Value = Value
+                    Found = True
+                End If
+            Next elem
+
+            ' The new add element goes at the end of appSettings with key first, then value.
+            If Not Found Then
+                '追加
+                newElem = Doc.CreateElement("add")
+                newKey = Doc.CreateAttribute("key")
+                newKey.Value = Key
+                newValue = Doc.CreateAttribute("value")
+                newValue.Value = Value
+
+                newElem.Attributes.Append(newKey)
+                newElem.Attributes.Append(newValue)
+                Doc.Item("configuration").Item("appSettings").AppendChild(newElem)
+
+            End If
+            ' The whole document is written back, and only when no step above has thrown.
+            Doc.Save(FilePath)
         Catch ex As Exception
             ' Any failure, including a missing file or element, is rethrown with the path in the
             ' message and the original as the inner exception.

@@ -435,9 +435,9 @@ Public Class DacBase
                 Return Nothing
             End Get
             Set(ByVal Value As Parameter)
-                For Each p As Parameter In Me.m_Parameters
-                    If p.ParameterName = n Then
-                        p = Value
+                For i As Integer = 0 To Me.m_Parameters.Length - 1
+                    If Me.m_Parameters(i).ParameterName = n Then
+                        Me.m_Parameters(i) = Value
                         Exit For
                     End If
                 Next

@@ -55,10 +55,9 @@ Public Class uclFunction
         RaiseEvent F3FormKeyDown(sender, e)
     End Sub
 
-    ''' <summary>
-    ''' Left empty, so F4PageKeyDown and F4FormKeyDown are never raised.
-    ''' </summary>
     Private Sub btnF4_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnF4.Click
+        RaiseEvent F4PageKeyDown(sender, e)
+        RaiseEvent F4FormKeyDown(sender, e)
     End Sub
     Private Sub btnF5_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnF5.Click
         RaiseEvent F5PageKeyDown(sender, e)
@@ -110,9 +109,9 @@ Public Class uclFunction
             Case Keys.F3
                 e.Handled = True
                 btnF3.DoClick()
-            ' F4 is reserved. Handled stays False and no button is clicked, so F4 keeps its normal
-            ' handling.
             Case Keys.F4
+                e.Handled = True
+                btnF4.DoClick()
             Case Keys.F5
                 e.Handled = True
                 btnF5.DoClick()

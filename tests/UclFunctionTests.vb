@@ -43,7 +43,6 @@ Public Class UclFunctionTests
             Application.DoEvents()
 
             For n As Integer = 1 To 12
-                If n = 4 Then Continue For
                 raised.Clear()
                 Dim e As KeyEventArgs = form.Press(CType([Enum].Parse(GetType(Keys), "F" & n), Keys))
                 Assert.True(e.Handled, "F" & n)

@@ -118,6 +118,13 @@ Public Class UtilityTests
     End Sub
 
     <Fact>
+    Public Sub ConfigUtil_EmptyPathUsesTheExesOwnConfig()
+        Dim value As String = Guid.NewGuid().ToString()
+        ConfigUtil.SetAppSettingsProperty("DefaultFileKey", value)
+        Assert.Equal(value, ConfigUtil.GetAppSettingsProperty("DefaultFileKey"))
+    End Sub
+
+    <Fact>
     Public Sub ConfigUtil_ConfigElementCreatesParentUpdatesAndKeepsOthers()
         Dim file As String = NewConfig()
         ConfigUtil.SetConfigElement("servers", "server", "name", "main", New String() {"host", "port"}, New String() {"h1", "10"}, file)
