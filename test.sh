@@ -3,6 +3,8 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
+bash stubs/native/build.sh
+export LD_LIBRARY_PATH="$PWD/stubs/native/lib${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
 dotnet build tests/JalnorexIxvorioePAPClientProfile.Tests.vbproj -nologo -v q
 out=$(mktemp)
 set +e
