@@ -216,7 +216,7 @@ Public Class UtilityTests
         Assert.True(util.TestArchive(zip))
 
         Dim bytes As Byte() = System.IO.File.ReadAllBytes(zip)
-        bytes(40) = bytes(40) Xor CByte(&HFF)
+        bytes(14) = bytes(14) Xor CByte(&HFF)
         Dim bad As String = Path.Combine(root, "bad.zip")
         System.IO.File.WriteAllBytes(bad, bytes)
         Assert.False(util.TestArchive(bad))
