@@ -288,16 +288,16 @@ Friend Class TdsSession
         Dim doneToken As Byte = If(inProc, DONEINPROC_TOKEN, DONE_TOKEN)
         Dim more As Integer = If(inProc, DONE_MORE, 0)
         Try
-            Dim results As Integer = 0
+            ' A result set's DONE is written once it is known whether another statement's DONE follows it.
+            Dim pendingRows As Integer = -1
             Dim affected As Integer
             Using cmd As New SqliteCommand(sql, db)
                 cmd.Parameters.AddRange(parameters.ToArray())
                 Using rd As SqliteDataReader = cmd.ExecuteReader()
                     Do
                         If rd.FieldCount > 0 Then
-                            Dim count As Integer = WriteResultSet(rd)
-                            WriteDone(doneToken, DONE_MORE Or DONE_COUNT, CMD_SELECT, count)
-                            results += 1
+                            If pendingRows >= 0 Then WriteDone(doneToken, DONE_MORE Or DONE_COUNT, CMD_SELECT, pendingRows)
+                            pendingRows = WriteResultSet(rd)
                         End If
                     Loop While rd.NextResult()
                     affected = rd.RecordsAffected
@@ -306,14 +306,12 @@ Friend Class TdsSession
             Dim keyword As String = sql.TrimStart().Split(New Char() {" "c, ControlChars.Tab, ControlChars.Cr, ControlChars.Lf})(0).ToUpperInvariant()
             Dim command As Integer = Array.IndexOf(New String() {"INSERT", "DELETE", "UPDATE"}, keyword)
             If command >= 0 Then
+                If pendingRows >= 0 Then WriteDone(doneToken, DONE_MORE Or DONE_COUNT, CMD_SELECT, pendingRows)
                 WriteDone(doneToken, more Or DONE_COUNT, &HC3 + command, affected)
-            ElseIf results = 0 Then
-                WriteDone(doneToken, more, 0, 0)
+            ElseIf pendingRows >= 0 Then
+                WriteDone(doneToken, more Or DONE_COUNT, CMD_SELECT, pendingRows)
             Else
-                ' The last result set's DONE ends the statement.
-                response.Position -= 12
-                response.WriteByte(CByte(more Or DONE_COUNT))
-                response.Position = response.Length
+                WriteDone(doneToken, more, 0, 0)
             End If
             Return True
         Catch ex As Exception
