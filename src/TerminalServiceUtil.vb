@@ -101,6 +101,14 @@ Public Class TerminalServiceUtil
             For i = 0 To count - 1
                 Dim pinfo As New IntPtr(memory.ToInt64 + size * i)
                 result(i) = CType(Marshal.PtrToStructure(pinfo, GetType(WTSProcessInfo)), WTSProcessInfo)
+                ' The SID lies in the system buffer freed below, so UserSid is pointed at a copy
+                ' (8 bytes plus 4 per sub-authority) that the caller frees with Marshal.FreeHGlobal.
+                If Not result(i).UserSid.Equals(IntPtr.Zero) Then
+                    Dim sid(7 + 4 * Marshal.ReadByte(result(i).UserSid, 1)) As Byte
+                    Marshal.Copy(result(i).UserSid, sid, 0, sid.Length)
+                    result(i).UserSid = Marshal.AllocHGlobal(sid.Length)
+                    Marshal.Copy(sid, 0, result(i).UserSid, sid.Length)
+                End If
             Next
             Return result
         Catch ex As Exception

@@ -1,5 +1,6 @@
 Imports System.ComponentModel
 Imports System.Linq
+Imports System.Security.Principal
 
 Public Class WindowsApiTests
 
@@ -48,6 +49,8 @@ Public Class WindowsApiTests
         Dim self As Process = Process.GetCurrentProcess()
         Dim mine As TerminalServiceUtil.WTSProcessInfo = TerminalServiceUtil.GetProcessInfos(TerminalServiceUtil.CurrentServerHandle).Single(Function(p) p.ProcessId = self.Id)
         Assert.Equal(File.ReadAllText("/proc/self/comm").Trim(), mine.ProcessName)
+        Dim uid As String = File.ReadAllLines("/proc/self/status").First(Function(l) l.StartsWith("Uid:")).Split(ControlChars.Tab)(1)
+        Assert.Equal("S-1-22-1-" & uid, New SecurityIdentifier(mine.UserSid).Value)
         Dim session As TerminalServiceUtil.WTSSessionInfo = TerminalServiceUtil.GetSessionInfos(TerminalServiceUtil.CurrentServerHandle).Single(Function(s) s.SessionId = mine.SessionId)
         Assert.Equal(TerminalServiceUtil.ConnectState.Active, session.State)
         Assert.False(String.IsNullOrEmpty(session.WinStationName))

@@ -1,7 +1,7 @@
 /* Stand-in for Windows' wtsapi32.dll: the session and process enumeration that TerminalServiceUtil
  * calls, answered for the current server (handle 0) from this machine's /proc. Each call hands out
- * one allocation holding the array and its strings, which WTSFreeMemory frees. Built as
- * libwtsapi32.so for Mono. */
+ * one allocation holding the array, its strings and its user SIDs (S-1-22-1-<uid>), which
+ * WTSFreeMemory overwrites and frees, so a read after it shows. Built as libwtsapi32.so for Mono. */
 #include <ctype.h>
 #include <dirent.h>
 #include <errno.h>
@@ -74,6 +74,14 @@ static void station_name(int session, char *name, size_t size)
     else snprintf(name, size, "tty%u:%u", major, minor);
 }
 
+/* One block for a call's answer, with its size kept ahead of it for WTSFreeMemory. */
+static char *wts_alloc(size_t size)
+{
+    size_t *block = malloc(sizeof(size_t) * 2 + size);
+    block[0] = size;
+    return (char *)(block + 2);
+}
+
 static int bad_server(void *server)
 {
     if (server == NULL) return 0;
@@ -99,7 +107,7 @@ int WTSEnumerateSessions(void *server, uint32_t reserved, uint32_t version, WTS_
         station_name(procs[i].session, names[found], sizeof names[found]);
         text += strlen(names[found++]) + 1;
     }
-    mem = malloc(sizeof(WTS_SESSION_INFO) * found + text + 1);
+    mem = wts_alloc(sizeof(WTS_SESSION_INFO) * found + text + 1);
     s = mem + sizeof(WTS_SESSION_INFO) * found;
     for (i = 0; i < found; i++) {
         WTS_SESSION_INFO *info = (WTS_SESSION_INFO *)mem + i;
@@ -122,20 +130,22 @@ int WTSEnumerateProcesses(void *server, uint32_t reserved, uint32_t version, WTS
     int n, i;
     size_t text = 0;
     char *mem, *s;
-    unsigned int *uids;
+    uint32_t *sids;
     if (bad_server(server)) return 0;
     if ((n = list_procs(&procs)) < 0) return 0;
     for (i = 0; i < n; i++) text += strlen(procs[i].comm) + 1;
-    mem = malloc(sizeof(WTS_PROCESS_INFO) * n + sizeof(unsigned int) * n + text + 1);
-    uids = (unsigned int *)(mem + sizeof(WTS_PROCESS_INFO) * n);
-    s = (char *)(uids + n);
+    mem = wts_alloc(sizeof(WTS_PROCESS_INFO) * n + 16 * n + text + 1);
+    sids = (uint32_t *)(mem + sizeof(WTS_PROCESS_INFO) * n);
+    s = (char *)(sids + 4 * n);
     for (i = 0; i < n; i++) {
         WTS_PROCESS_INFO *info = (WTS_PROCESS_INFO *)mem + i;
         info->SessionId = procs[i].session;
         info->ProcessId = procs[i].pid;
         info->ProcessName = strcpy(s, procs[i].comm);
-        uids[i] = procs[i].uid;
-        info->UserSid = &uids[i];
+        /* Revision 1, two sub-authorities, authority 22; then 1 and the uid, little-endian. */
+        memcpy(&sids[4 * i], "\x01\x02\x00\x00\x00\x00\x00\x16\x01\x00\x00\x00", 12);
+        sids[4 * i + 3] = procs[i].uid;
+        info->UserSid = &sids[4 * i];
         s += strlen(s) + 1;
     }
     free(procs);
@@ -146,5 +156,7 @@ int WTSEnumerateProcesses(void *server, uint32_t reserved, uint32_t version, WTS
 
 void WTSFreeMemory(void *memory)
 {
-    free(memory);
+    size_t *block = (size_t *)memory - 2;
+    memset(block, 0xdd, sizeof(size_t) * 2 + block[0]);
+    free(block);
 }
