@@ -65,7 +65,7 @@ Public Class FileEncoder
                 Throw New Exception("指定されたファイルが取得できませんでした", ex)
             End Try
             Try
-                wb = New FileStream(EncodeFile, FileMode.Create)
+                wb = New FileStream(EncodeFile, FileMode.OpenOrCreate)
             Catch ex As Exception
                 Throw New Exception("ファイルが作成できませんでした", ex)
             End Try
@@ -93,8 +93,9 @@ Public Class FileEncoder
             '暗号化終了
             cs.FlushFinalBlock()
 
-            'バイナリ書込み
+            'バイナリ書込み(変換に成功してから既存の内容を消す)
             Dim buf() As Byte = CryptoWriter.ToArray()
+            wb.SetLength(0)
             bw.Write(buf)
             bw.Flush()
 

@@ -27,7 +27,7 @@ Public Class NullReplace
     Public Shared Function NStr(ByVal obj As Object) As String
 
         Dim retVal As String = ""
-        If IsDBNull(obj) Then
+        If IsDBNull(obj) OrElse obj Is Nothing Then
         Else
             retVal = CType(obj, String)
         End If

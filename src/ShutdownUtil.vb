@@ -44,24 +44,29 @@ Public Class ShutdownUtil
             Throw New Exception("トークンを取得できませんでした。")
         End If
 
-        'LUIDを検索
-        Dim luid As Long = 0
-        If Not LookupPrivilegeValue(Nothing, _
-            "SeShutdownPrivilege", luid) Then
-            Throw New Exception("LUIDを取得できませんでした。")
-        End If
+        Try
+            'LUIDを検索
+            Dim luid As Long = 0
+            If Not LookupPrivilegeValue(Nothing, _
+                "SeShutdownPrivilege", luid) Then
+                Throw New Exception("LUIDを取得できませんでした。")
+            End If
 
-        'SE_SHUTDOWN_NAME特権を有効にする
-        Dim tp As New TOKEN_PRIVILEGES()
-        tp.PrivilegeCount = 1
-        tp.Privilege = New LUID_AND_ATTRIBUTES()
-        tp.Privilege.Luid = luid
-        tp.Privilege.Attributes = SE_PRIVILEGE_ENABLED
-        If Not AdjustTokenPrivileges(hToken, False, tp, 0, _
-            IntPtr.Zero, IntPtr.Zero) Then
-            Throw New Exception( _
-                "SE_SHUTDOWN_NAME特権を設定できませんでした。")
-        End If
+            'SE_SHUTDOWN_NAME特権を有効にする
+            Dim tp As New TOKEN_PRIVILEGES()
+            tp.PrivilegeCount = 1
+            tp.Privilege = New LUID_AND_ATTRIBUTES()
+            tp.Privilege.Luid = luid
+            tp.Privilege.Attributes = SE_PRIVILEGE_ENABLED
+            If Not AdjustTokenPrivileges(hToken, False, tp, 0, _
+                IntPtr.Zero, IntPtr.Zero) Then
+                Throw New Exception( _
+                    "SE_SHUTDOWN_NAME特権を設定できませんでした。")
+            End If
+        Finally
+            'トークンを閉じる
+            CloseHandle(hToken)
+        End Try
     End Sub
 
     ''' <summary>ExitWindowsEx関数呼び出し用の構造体</summary>
@@ -90,6 +95,9 @@ Public Class ShutdownUtil
     End Function
     <DllImport("advapi32.dll", EntryPoint:="AdjustTokenPrivileges")> _
     Private Shared Function AdjustTokenPrivileges(ByVal TokenHandle As IntPtr, ByVal DisableAllPrivileges As Boolean, ByRef NewState As TOKEN_PRIVILEGES, ByVal BufferLength As Integer, ByVal PreviousState As IntPtr, ByVal ReturnLength As IntPtr) As Boolean
+    End Function
+    <DllImport("kernel32.dll", EntryPoint:="CloseHandle")> _
+    Private Shared Function CloseHandle(ByVal hObject As IntPtr) As Boolean
     End Function
 
     Private Const TOKEN_ADJUST_PRIVILEGES As Integer = &H20 'OpenProcessToken
