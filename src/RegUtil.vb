@@ -19,7 +19,7 @@ Public Class RegUtil
         If Path Is Nothing Then
             reg = Registry.LocalMachine.OpenSubKey(REGULARPATH, False)
         Else
-            reg = Registry.LocalMachine.OpenSubKey("SOFTWARE\JalnorexSoftware\" & Path, False)
+            reg = Registry.LocalMachine.OpenSubKey(REGULARPATH & "\" & Path, False)
         End If
 
         If reg Is Nothing Then Return Nothing
@@ -38,7 +38,7 @@ Public Class RegUtil
         If Path Is Nothing Then
             reg = Registry.LocalMachine.OpenSubKey(REGULARPATH, False)
         Else
-            reg = Registry.LocalMachine.OpenSubKey("SOFTWARE\JalnorexSoftware\" & Path, False)
+            reg = Registry.LocalMachine.OpenSubKey(REGULARPATH & "\" & Path, False)
         End If
 
         If reg Is Nothing Then Return Nothing
@@ -57,7 +57,7 @@ Public Class RegUtil
         If Path Is Nothing Then
             reg = Registry.LocalMachine.OpenSubKey(REGULARPATH, False)
         Else
-            reg = Registry.LocalMachine.OpenSubKey("SOFTWARE\JalnorexSoftware\" & Path, False)
+            reg = Registry.LocalMachine.OpenSubKey(REGULARPATH & "\" & Path, False)
         End If
 
         If reg Is Nothing Then Return False
@@ -76,7 +76,7 @@ Public Class RegUtil
         If Path Is Nothing Then
             reg = Registry.LocalMachine.OpenSubKey(REGULARPATH, False)
         Else
-            reg = Registry.LocalMachine.OpenSubKey("SOFTWARE\JalnorexSoftware\" & Path, False)
+            reg = Registry.LocalMachine.OpenSubKey(REGULARPATH & "\" & Path, False)
         End If
 
         If reg Is Nothing Then Return Nothing
@@ -102,7 +102,7 @@ Public Class RegUtil
         If Path Is Nothing Then
             reg = Registry.LocalMachine.CreateSubKey(REGULARPATH)
         Else
-            reg = Registry.LocalMachine.CreateSubKey("SOFTWARE\JalnorexSoftware\" & Path)
+            reg = Registry.LocalMachine.CreateSubKey(REGULARPATH & "\" & Path)
         End If
 
         reg.SetValue(Key, setData)
@@ -117,7 +117,7 @@ Public Class RegUtil
         If Path Is Nothing Then
             reg = Registry.LocalMachine.CreateSubKey(REGULARPATH)
         Else
-            reg = Registry.LocalMachine.CreateSubKey("SOFTWARE\JalnorexSoftware\" & Path)
+            reg = Registry.LocalMachine.CreateSubKey(REGULARPATH & "\" & Path)
         End If
 
         reg.SetValue(Key, setData)
@@ -132,7 +132,7 @@ Public Class RegUtil
         If Path Is Nothing Then
             reg = Registry.LocalMachine.CreateSubKey(REGULARPATH)
         Else
-            reg = Registry.LocalMachine.CreateSubKey("SOFTWARE\JalnorexSoftware\" & Path)
+            reg = Registry.LocalMachine.CreateSubKey(REGULARPATH & "\" & Path)
         End If
 
         reg.SetValue(Key, setData)
@@ -147,7 +147,7 @@ Public Class RegUtil
         If Path Is Nothing Then
             reg = Registry.LocalMachine.CreateSubKey(REGULARPATH)
         Else
-            reg = Registry.LocalMachine.CreateSubKey("SOFTWARE\JalnorexSoftware\" & Path)
+            reg = Registry.LocalMachine.CreateSubKey(REGULARPATH & "\" & Path)
         End If
 
         reg.SetValue(Key, setData)
