@@ -73,7 +73,6 @@ Public Class DacBase
                                  ByVal parameters As ParameterCollection _
                                  , Optional ByVal dataVersion As Integer = 0) As DataTable
         Dim da As SqlDataAdapter = New SqlDataAdapter()
-        Dim param As SqlParameter
         Try
             da.SelectCommand = New SqlCommand()
             da.SelectCommand.CommandType = comType
@@ -93,7 +92,7 @@ Public Class DacBase
             ' parameters must not be Nothing. An empty collection adds no parameters. Parameters
             ' are added in the order they were added to the collection.
             For i As Integer = 0 To parameters.Length - 1
-                param = da.SelectCommand.Parameters.Add(parameters.Items(i).ParameterName, parameters.Items(i).DbType)
+                da.SelectCommand.Parameters.Add(parameters.Items(i).ParameterName, parameters.Items(i).DbType)
                 ' The value is set by name lookup, so each name should appear once. With
                 ' duplicates, the first would receive every value. Pass DBNull.Value for SQL NULL,
                 ' since a Nothing value is not sent.
@@ -153,7 +152,6 @@ Public Class DacBase
         ' con must not be Nothing. The command is created outside Try, so a failure here is not
         ' wrapped.
         Dim cmd As SqlCommand = con.CreateCommand()
-        Dim param As SqlParameter
         Try
             If trans IsNot Nothing Then
                 cmd.Transaction = trans
@@ -163,7 +161,7 @@ Public Class DacBase
             cmd.CommandText = ReplaceDataVersion(DataVersion, sql)
 
             For i As Integer = 0 To parameters.Length - 1
-                param = cmd.Parameters.Add(parameters.Items(i).ParameterName, parameters.Items(i).DbType)
+                cmd.Parameters.Add(parameters.Items(i).ParameterName, parameters.Items(i).DbType)
                 cmd.Parameters.Item(parameters.Items(i).ParameterName).Value = parameters.Items(i).Value
             Next
 
@@ -216,7 +214,6 @@ Public Class DacBase
                                  ByVal parameters As ParameterCollection _
                                  , Optional ByVal DataVersion As Integer = 0) As Integer
         Dim cmd As SqlCommand = con.CreateCommand()
-        Dim param As SqlParameter
         Try
             If trans IsNot Nothing Then
                 cmd.Transaction = trans
@@ -226,7 +223,7 @@ Public Class DacBase
             cmd.CommandText = ReplaceDataVersion(DataVersion, sql)
 
             For i As Integer = 0 To parameters.Length - 1
-                param = cmd.Parameters.Add(parameters.Items(i).ParameterName, parameters.Items(i).DbType)
+                cmd.Parameters.Add(parameters.Items(i).ParameterName, parameters.Items(i).DbType)
                 cmd.Parameters.Item(parameters.Items(i).ParameterName).Value = parameters.Items(i).Value
             Next
 
@@ -285,7 +282,6 @@ Public Class DacBase
                                  ByVal parameters As ParameterCollection _
                                  , Optional ByVal DataVersion As Integer = 0) As Integer
         Dim cmd As SqlCommand = con.CreateCommand()
-        Dim param As SqlParameter
         Try
             If trans IsNot Nothing Then
                 cmd.Transaction = trans
@@ -295,7 +291,7 @@ Public Class DacBase
             cmd.CommandText = ReplaceDataVersion(DataVersion, sql)
 
             For i As Integer = 0 To parameters.Length - 1
-                param = cmd.Parameters.Add(parameters.Items(i).ParameterName, parameters.Items(i).DbType)
+                cmd.Parameters.Add(parameters.Items(i).ParameterName, parameters.Items(i).DbType)
                 cmd.Parameters.Item(parameters.Items(i).ParameterName).Value = parameters.Items(i).Value
             Next
 
@@ -351,7 +347,6 @@ Public Class DacBase
                                  ByVal parameters As ParameterCollection _
                                  , Optional ByVal DataVersion As Integer = 0) As Integer
         Dim cmd As SqlCommand = con.CreateCommand()
-        Dim param As SqlParameter
         Try
             If Not trans Is Nothing Then
                 cmd.Transaction = trans
@@ -361,7 +356,7 @@ Public Class DacBase
             cmd.CommandText = ReplaceDataVersion(DataVersion, sql)
 
             For i As Integer = 0 To parameters.Length - 1
-                param = cmd.Parameters.Add(parameters.Items(i).ParameterName, parameters.Items(i).DbType)
+                cmd.Parameters.Add(parameters.Items(i).ParameterName, parameters.Items(i).DbType)
                 cmd.Parameters.Item(parameters.Items(i).ParameterName).Value = parameters.Items(i).Value
             Next
 
