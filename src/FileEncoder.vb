@@ -84,8 +84,7 @@ Public Class FileEncoder
             cs = New CryptoStream(CryptoWriter, encryptor, CryptoStreamMode.Write)
 
             'バイナリ読込み
-            Dim EncodeData As Byte() = New Byte(rb.Length) {}
-            EncodeData = eb.ReadBytes(rb.Length)
+            Dim EncodeData As Byte() = eb.ReadBytes(rb.Length)
 
             '暗号・複号化書込み
             cs.Write(EncodeData, 0, EncodeData.Length)
@@ -201,10 +200,7 @@ Public Class FileEncoder
             '暗号化終了
             cs.FlushFinalBlock()
 
-            Dim EncBuf() As Byte = New Byte(SourceData.Length) {}
-            EncBuf = CryptoWriter.ToArray()
-
-            Return EncBuf
+            Return CryptoWriter.ToArray()
 
 
         Catch ex As Exception
