@@ -89,7 +89,7 @@ Public Class uclFunction
     End Sub
     Private Sub btnF12_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnF12.Click
         RaiseEvent F12PageKeyDown(sender, e)
-        RaiseEvent F12FormKeyDown(Sender, e)
+        RaiseEvent F12FormKeyDown(sender, e)
     End Sub
     ''' <summary>
     ''' A form's KeyDown fires for keys pressed while a child control has focus only when the form's
